@@ -76,6 +76,8 @@ Partial Public Class ProcessPrint
                 factory.UserName = objSystem.MQUserName
                 factory.Password = objSystem.MQPassword
                 factory.Protocol = Protocols.DefaultProtocol
+                ' Background I/O threads let the process end once the main loop ends.
+                factory.UseBackgroundThreadsForIO = True
             End If
             Console.WriteLine("End InitSettings")
         Catch ex As Exception
@@ -336,7 +338,7 @@ Partial Public Class ProcessPrint
                                         ' cache is cleared so later jobs reload their
                                         ' templates. Neither failure reaches the outer Catch,
                                         ' so the job still ends as printed.
-                                        PrintTaskDetail.AppendLine(FileWrite.GetPrinterLogContent(exPrint.ToString(), Printer))
+                                        PrintTaskDetail.AppendLine(FileWrite.GetPrinterLogContent(Printer, exPrint.ToString()))
                                         Try
                                             PrintLabelReportEntity.LabelData = New reportStimu(PrintLabelReportEntity.LabelVersion, PrintLabelReportEntity.LabelName, PrintLabelReportEntity.LabelPath)
                                             PrintLabelReportEntity.LabelData.Report.Clone().Print(False, PrinterSettings)

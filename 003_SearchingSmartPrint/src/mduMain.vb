@@ -1,0 +1,6 @@
+Module mduMain
+    Public Sub Main()
+        Dim objProcess As New ProcessPrint
+        objProcess.StartServer()
+    End Sub
+End Module

@@ -1,0 +1,19 @@
+#!/usr/bin/env bash
+# Installs from Debian's packages what the suite needs, starts what it runs against (an X display
+# :99, the RabbitMQ broker, cupsd with the cups-pdf printer PDF1) and builds every program into bin/.
+set -e
+cd "$(dirname "$0")/.."
+sudo=$([ "$(id -u)" = 0 ] || echo sudo)
+pkgs="mono-complete xvfb rabbitmq-server cups printer-driver-cups-pdf poppler-utils"
+missing=$(for p in $pkgs; do dpkg -s "$p" >/dev/null 2>&1 || echo "$p"; done)
+if [ -n "$missing" ]; then
+  $sudo apt-get update -qq
+  $sudo env DEBIAN_FRONTEND=noninteractive apt-get install -y -qq --no-install-recommends $missing >/dev/null
+fi
+pgrep -x Xvfb >/dev/null || (Xvfb :99 >/dev/null 2>&1 &)
+$sudo rabbitmqctl -q status >/dev/null 2>&1 || $sudo rabbitmq-server -detached
+$sudo rabbitmqctl -q await_startup
+pgrep -x cupsd >/dev/null || $sudo cupsd
+until lpstat -r >/dev/null 2>&1; do sleep 0.5; done
+lpstat -p PDF1 >/dev/null 2>&1 || $sudo lpadmin -p PDF1 -v cups-pdf:/ -E -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd 2>/dev/null
+dotnet build SearchingSmartPrint.slnx -v q -nologo

@@ -25,8 +25,9 @@ Public Class ProcessPrintTests
 
     <Fact>
     Public Sub PrintsQueuedTaskWithLabelFromServerAndConfirmsIt()
-        Dim marker As String = "M" & Guid.NewGuid().ToString("N").Substring(0, 12)
         Dim taskId As String = CStr(DateTime.Now.Ticks Mod 1000000000)
+        ' Digits only: the PDF's text turns letter pairs such as "ff" into ligatures.
+        Dim marker As String = "N" & taskId
         Dim work As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), marker)).FullName
         File.WriteAllText(Path.Combine(work, "test.mrt#1.0"), "Code: {CODE}")
         File.WriteAllText(Path.Combine(work, "tasks.tsv"), "QUEUE_ID" & vbTab & "QUEUE_PRINTER" & vbTab & "QUEUE_LABEL" & vbTab & "QUEUE_PRINTTIMES" & vbTab & "QUEUE_LANDSCAPE" & vbTab & "QUEUE_DATA" & vbLf &

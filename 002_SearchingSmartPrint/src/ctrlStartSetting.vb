@@ -46,7 +46,7 @@ Public Class ctrlStartSetting
                 End If
             Next
 
-            ' Here a registered service counts as running. On Yes, SmartPrintService.exe beside
+            ' Here a registered service counts as running. On Yes, MQPrintClientService.exe beside
             ' this executable uninstalls it, and WaitForExit blocks the UI until that ends.
             Dim sc As ServiceController() = ServiceController.GetServices()
             For Each s As ServiceController In sc
@@ -55,7 +55,7 @@ Public Class ctrlStartSetting
                     Dim res As DialogResult = MessageBox.Show("现在打印程序正在运行,是否要关闭程序更新配置", "提示", MessageBoxButtons.YesNo)
                     If res = DialogResult.Yes Then
                         Dim fil As New FileInfo(Application.ExecutablePath)
-                        Dim filePath As String = fil.Directory.ToString() + "\SmartPrintService.exe"
+                        Dim filePath As String = fil.Directory.ToString() + "\MQPrintClientService.exe"
                         Dim inProc As New Process()
                         inProc.StartInfo.Arguments = "Uninstall"
                         inProc.StartInfo.FileName = filePath
@@ -73,7 +73,7 @@ Public Class ctrlStartSetting
             If objSystem.StartMode = StartType.Service Then
                 '安装服务
                 Dim fil As New FileInfo(Application.ExecutablePath)
-                Dim filePath As String = fil.Directory.ToString() + "\SmartPrintService.exe"
+                Dim filePath As String = fil.Directory.ToString() + "\MQPrintClientService.exe"
                 Dim inProc As New Process()
                 inProc.StartInfo.Arguments = "Install"
                 inProc.StartInfo.FileName = filePath
@@ -128,7 +128,7 @@ Public Class ctrlStartSetting
                 For Each s As ServiceController In sc2
                     If s.ServiceName.ToUpper().Trim() = My.Settings.ServiceName.ToUpper().Trim() Then
                         Dim fil As New FileInfo(Application.ExecutablePath)
-                        Dim filePath As String = fil.Directory.ToString() + "/SmartPrintService.exe"
+                        Dim filePath As String = fil.Directory.ToString() + "/MQPrintClientService.exe"
                         Dim inProc As New Process()
                         inProc.StartInfo.Arguments = "Uninstall"
                         inProc.StartInfo.FileName = filePath
@@ -158,7 +158,7 @@ Public Class ctrlStartSetting
                 If Not bl Then
                     '安装服务
                     Dim fil As New FileInfo(Application.ExecutablePath)
-                    Dim filePath As String = fil.Directory.ToString() + "/SmartPrintService.exe"
+                    Dim filePath As String = fil.Directory.ToString() + "/MQPrintClientService.exe"
                     Dim inProc As New Process()
                     inProc.StartInfo.Arguments = "Install"
                     inProc.StartInfo.FileName = filePath
@@ -202,13 +202,13 @@ Public Class ctrlStartSetting
     ''' </summary>
     Private Sub AddStartMenu()
         Dim fil As New FileInfo(Application.ExecutablePath)
-        Dim filePath As String = fil.Directory.ToString() + "\SmartPrintApp.exe"
+        Dim filePath As String = fil.Directory.ToString() + "\MQPrintClientApp.exe"
         Dim wsh As IWshShell_Class, sc As IWshShortcut
         wsh = New IWshShell_ClassClass()
         If objSystem.StartMode <> StartType.Service Then
             If objSystem.AutoStart Then
                 '开机自动启动
-                Dim startUpFile As String = System.Environment.GetFolderPath(Environment.SpecialFolder.Startup) + "\SmartPrintApp.lnk" '其中Startup就是开机启动的意思
+                Dim startUpFile As String = System.Environment.GetFolderPath(Environment.SpecialFolder.Startup) + "\MQPrintClientApp.lnk" '其中Startup就是开机启动的意思
                 ' CreateShortcut opens an existing .lnk if one is there, so Save overwrites it
                 ' rather than failing.
                 sc = DirectCast(wsh.CreateShortcut(startUpFile), IWshShortcut)
@@ -217,7 +217,7 @@ Public Class ctrlStartSetting
                 sc.Description = "Contoso打印程序"
                 sc.Save()
             Else
-                Dim startUpFile As String = System.Environment.GetFolderPath(Environment.SpecialFolder.Startup) + "\SmartPrintApp.lnk" '其中Startup就是开机启动的意思
+                Dim startUpFile As String = System.Environment.GetFolderPath(Environment.SpecialFolder.Startup) + "\MQPrintClientApp.lnk" '其中Startup就是开机启动的意思
                 Dim filestart As New FileInfo(startUpFile)
                 If filestart.Exists Then
                     filestart.Delete()
@@ -226,7 +226,7 @@ Public Class ctrlStartSetting
                 '不让开机自动启动
             End If
         Else
-            Dim startUpFile As String = System.Environment.GetFolderPath(Environment.SpecialFolder.Startup) + "\SmartPrintApp.lnk" '其中Startup就是开机启动的意思
+            Dim startUpFile As String = System.Environment.GetFolderPath(Environment.SpecialFolder.Startup) + "\MQPrintClientApp.lnk" '其中Startup就是开机启动的意思
             Dim filestart As New FileInfo(startUpFile)
             If filestart.Exists Then
                 filestart.Delete()

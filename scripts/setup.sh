@@ -4,7 +4,7 @@
 set -e
 cd "$(dirname "$0")/.."
 sudo=$([ "$(id -u)" = 0 ] || echo sudo)
-pkgs="mono-complete xvfb fonts-wqy-microhei rabbitmq-server cups printer-driver-cups-pdf poppler-utils"
+pkgs="mono-complete xvfb trayer fonts-wqy-microhei rabbitmq-server cups printer-driver-cups-pdf poppler-utils"
 missing=$(for p in $pkgs; do dpkg -s "$p" >/dev/null 2>&1 || echo "$p"; done)
 if [ -n "$missing" ]; then
   $sudo apt-get update -qq

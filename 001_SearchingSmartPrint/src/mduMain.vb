@@ -174,7 +174,7 @@ Module mduMain
         Else
             Dim config As New ApplicationConfig()
             Select Case config.StartMode
-                Case StartType.WINFORM
+                Case StartType.Form
                     ' If the service is installed, it is uninstalled before the window opens. The
                     ' wait keeps the form from opening while the uninstall is still running.
                     For Each val As ServiceController In ServiceController.GetServices()

@@ -6,14 +6,17 @@ Imports System.Threading
 ''' boxes that open meanwhile.
 ''' </summary>
 Friend Module FormDriver
+    Private AnswerFailure As Exception
 
     ''' <summary>
-    ''' Under Mono, xunit's test domain has no separator at the end of its base directory, to
-    ''' which the programs append their file names; a program's own domain has one.
+    ''' The tests run in the test host's own domain (xunit.runner.json: an unloaded test domain
+    ''' can hang under Mono), whose base directory is the host's: the programs find their files in
+    ''' their base directory, so it is pointed at this folder, with the separator at its end that a
+    ''' program's own base directory has.
     ''' </summary>
     Sub UseProgramFolder()
         Dim setup As AppDomainSetup = GetType(AppDomain).GetProperty("SetupInformationNoCopy", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(AppDomain.CurrentDomain)
-        setup.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c) & "/"
+        setup.ApplicationBase = IO.Path.GetDirectoryName(GetType(FormDriver).Assembly.Location) & "/"
     End Sub
 
     Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
@@ -22,14 +25,30 @@ Friend Module FormDriver
 
     ''' <summary>
     ''' Runs action; each window that opens meanwhile is handed to answer once, posted to the
-    ''' message loop, so that a window which answer opens in turn is answered too.
+    ''' message loop, so that a window which answer opens in turn is answered too. A window is
+    ''' answered from the tick after the one that first sees it, once its Load has ended. When answer
+    ''' fails, the windows opened meanwhile are closed, and its failure is thrown by OnUiThread.
     ''' </summary>
     Sub WhileModal(ByVal action As Action, ByVal answer As Action(Of Form))
         Dim seen As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
+        Dim pending As New HashSet(Of Form)
+        Dim opened As New List(Of Form)
         Using timer As New Windows.Forms.Timer With {.Interval = 200}
             AddHandler timer.Tick, Sub()
                                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                           If f.Visible AndAlso seen.Add(f) Then f.BeginInvoke(answer, f)
+                                           If f.Visible AndAlso Not seen.Contains(f) AndAlso Not pending.Add(f) Then
+                                               seen.Add(f)
+                                               opened.Insert(0, f)
+                                               f.BeginInvoke(New Action(Sub()
+                                                                            Try
+                                                                                answer(f)
+                                                                            Catch ex As Exception
+                                                                                AnswerFailure = If(AnswerFailure, ex)
+                                                                                opened.ForEach(Sub(o) o.Close())
+                                                                                Application.ExitThread()
+                                                                            End Try
+                                                                        End Sub))
+                                           End If
                                        Next
                                    End Sub
             timer.Start()
@@ -42,10 +61,14 @@ Friend Module FormDriver
     End Sub
 
     ''' <summary>
-    ''' Runs body on a thread of its own, as the program's UI thread, and rethrows its failure.
+    ''' Runs body on a thread of its own, as the program's UI thread, and rethrows its failure or
+    ''' that of an answer. After an answer has failed the thread is given a few seconds to end and
+    ''' is then aborted: under Mono a message loop can miss its end when a closing window calls
+    ''' DoEvents.
     ''' </summary>
     Sub OnUiThread(ByVal body As Action)
         Dim failure As Exception = Nothing
+        AnswerFailure = Nothing
         Dim ui As New Thread(Sub()
                                  Try
                                      body()
@@ -55,7 +78,12 @@ Friend Module FormDriver
                              End Sub)
         ui.SetApartmentState(ApartmentState.STA)
         ui.Start()
-        ui.Join()
+        Dim waits As Integer = 0
+        While Not ui.Join(500)
+            If AnswerFailure IsNot Nothing Then waits += 1
+            If waits = 6 Then ui.Abort()
+        End While
+        failure = If(AnswerFailure, failure)
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
     End Sub
 End Module

@@ -4,10 +4,11 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class ManagerPanelTests
-    Private ReadOnly ConfigFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Application.config")
+    Private ReadOnly ConfigFile As String
 
     Public Sub New()
         UseProgramFolder()
+        ConfigFile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Application.config")
     End Sub
 
     Private Shared Sub ShowPanel(ByVal panel As Control, ByVal body As Action)

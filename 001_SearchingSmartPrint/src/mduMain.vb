@@ -203,7 +203,7 @@ Module mduMain
                     '如果服务不存在自动安装
                     If Not serviceExist Then
                         Dim fi As New System.IO.FileInfo(Application.ExecutablePath)
-                        Dim path As String = fi.Directory.ToString & "\MQPrintClientService.exe"
+                        Dim path As String = fi.Directory.ToString & "/MQPrintClientService.exe"
                         Dim pc = New Process
                         pc.StartInfo.Arguments = "Install"
                         pc.StartInfo.FileName = path

@@ -28,7 +28,7 @@ Public Class AppStartTests
             Dim id As Integer
             If Integer.TryParse(Path.GetFileName(proc), id) Then
                 Try
-                    If File.ReadAllText(Path.Combine(proc, "cmdline")).Contains(AppDomain.CurrentDomain.BaseDirectory & "\MQPrintClientProcess.exe") Then found.Add(id)
+                    If File.ReadAllText(Path.Combine(proc, "cmdline")).Contains(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MQPrintClientProcess.exe")) Then found.Add(id)
                 Catch ex As IOException
                 End Try
             End If
@@ -103,6 +103,31 @@ Public Class AppStartTests
             Assert.IsType(Of frm_Tray)(opened.Single())
             Assert.Empty(Workers())
         Finally
+            File.WriteAllText(ConfigFile, OriginalConfig)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ServiceModeInstallsAndStartsTheServiceAndTrayModeStopsAndRemovesIt()
+        Dim installed As Func(Of ServiceProcess.ServiceController) = Function() ServiceProcess.ServiceController.GetServices().SingleOrDefault(Function(s) s.ServiceName.ToUpper() = "MQPRINTCLIENTSERVICE")
+        Dim status As Func(Of ServiceProcess.ServiceControllerStatus) = Function() New ServiceProcess.ServiceController("MQPrintClientService").Status
+        ' The app finds the service program beside its own executable, so it runs as a program here.
+        Dim app As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MQPrintClientApp.exe")
+        Try
+            Dim config As New ApplicationConfig()
+            config.StartMode = StartType.Service
+            config.SaveData()
+            Assert.True(Process.Start(app).WaitForExit(60000), "service mode did not end")
+            Assert.NotNull(installed())
+            WaitFor(Function() status() = ServiceProcess.ServiceControllerStatus.Running AndAlso Workers().Count = 1, "the service runs the worker")
+
+            config.StartMode = StartType.Tray
+            config.SaveData()
+            Dim tray As Process = Process.Start(app)
+            WaitFor(Function() installed() Is Nothing AndAlso status() = ServiceProcess.ServiceControllerStatus.Stopped AndAlso Workers().Count = 1, "the service is removed and the tray runs the worker")
+            tray.Kill()
+        Finally
+            Workers().ForEach(Sub(id) Process.GetProcessById(id).Kill())
             File.WriteAllText(ConfigFile, OriginalConfig)
         End Try
     End Sub

@@ -69,12 +69,12 @@ Public Class StandartService
         MQLogger.LogMessage("Single MQ Service Starting...")
         ' Looks in the Process subfolder first, then the base directory. The error names the first
         ' path tried.
-        Dim vbspath As String = AppDomain.CurrentDomain.BaseDirectory & "\Process\" & ProcessName
+        Dim vbspath As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Process", ProcessName)
 
         If (Not (System.IO.File.Exists(vbspath))) Then
 
             Dim errpath As String = vbspath + "文件不存在!"
-            vbspath = AppDomain.CurrentDomain.BaseDirectory & "\" & ProcessName
+            vbspath = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ProcessName)
             If (Not (System.IO.File.Exists(vbspath))) Then
 
                 Throw (New Exception(errpath))   'explode hard for fastest notice

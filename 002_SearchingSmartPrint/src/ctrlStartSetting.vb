@@ -55,7 +55,7 @@ Public Class ctrlStartSetting
                     Dim res As DialogResult = MessageBox.Show("现在打印程序正在运行,是否要关闭程序更新配置", "提示", MessageBoxButtons.YesNo)
                     If res = DialogResult.Yes Then
                         Dim fil As New FileInfo(Application.ExecutablePath)
-                        Dim filePath As String = fil.Directory.ToString() + "\MQPrintClientService.exe"
+                        Dim filePath As String = fil.Directory.ToString() + "/MQPrintClientService.exe"
                         Dim inProc As New Process()
                         inProc.StartInfo.Arguments = "Uninstall"
                         inProc.StartInfo.FileName = filePath
@@ -73,7 +73,7 @@ Public Class ctrlStartSetting
             If objSystem.StartMode = StartType.Service Then
                 '安装服务
                 Dim fil As New FileInfo(Application.ExecutablePath)
-                Dim filePath As String = fil.Directory.ToString() + "\MQPrintClientService.exe"
+                Dim filePath As String = fil.Directory.ToString() + "/MQPrintClientService.exe"
                 Dim inProc As New Process()
                 inProc.StartInfo.Arguments = "Install"
                 inProc.StartInfo.FileName = filePath

@@ -226,7 +226,7 @@ Public NotInheritable Class ApplicationConfig
         If pathStr.Trim.Length > 0 Then
             Me.pConfig = New ConfigManager(pathStr)
         Else
-            Me.pConfig = New ConfigManager(AppDomain.CurrentDomain.BaseDirectory + "Application.config")
+            Me.pConfig = New ConfigManager(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Application.config"))
         End If
     End Sub
 

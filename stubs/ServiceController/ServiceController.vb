@@ -9,7 +9,8 @@ Namespace System.ServiceProcess
     ''' <summary>
     ''' Stand-in for Windows' service control manager. The services are the keys under
     ''' HKLM\SYSTEM\CurrentControlSet\Services that hold an ImagePath. Start runs that program
-    ''' under Mono's mono-service, from its own folder, with a lock file in the temp folder; the
+    ''' under Mono's mono-service, from its own folder, with a lock file in the temp folder named
+    ''' after the service in lower case (Mono's registry keeps key names in lower case); the
     ''' service is Running while the process named in the lock file lives, and Stop sends it
     ''' SIGTERM, which runs its OnStop.
     ''' </summary>
@@ -32,7 +33,7 @@ Namespace System.ServiceProcess
 
         Private ReadOnly Property LockFile As String
             Get
-                Return IO.Path.Combine(IO.Path.GetTempPath(), ServiceName & ".lock")
+                Return IO.Path.Combine(IO.Path.GetTempPath(), ServiceName.ToLowerInvariant() & ".lock")
             End Get
         End Property
 

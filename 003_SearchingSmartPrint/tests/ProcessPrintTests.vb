@@ -23,43 +23,107 @@ Public Class ProcessPrintTests
         End Try
     End Function
 
+    ''' <summary>
+    ''' A task file with one task for the printer per id, and the label test.mrt#1.0. Each task's
+    ''' data is N and its id, in digits only: the PDF's text turns letter pairs such as "ff" into
+    ''' ligatures.
+    ''' </summary>
+    Private Shared Function WriteTasks(ByVal ids() As String, ByVal labels() As String) As String
+        Dim work As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "tasks" & ids(0))).FullName
+        File.WriteAllText(Path.Combine(work, "test.mrt#1.0"), "Code: {CODE}")
+        Dim lines As New List(Of String) From {String.Join(vbTab, "QUEUE_ID", "QUEUE_PRINTER", "QUEUE_LABEL", "QUEUE_PRINTTIMES", "QUEUE_LANDSCAPE", "QUEUE_DATA")}
+        For i As Integer = 0 To ids.Length - 1
+            lines.Add(String.Join(vbTab, ids(i), Printer, labels(i), "1", "False", "<NewDataSet><Data><CODE>N" & ids(i) & "</CODE></Data></NewDataSet>"))
+        Next
+        File.WriteAllLines(Path.Combine(work, "tasks.tsv"), lines)
+        Return work
+    End Function
+
+    ''' <summary>
+    ''' Starts the print-server stand-in; the lines it prints are collected in output.
+    ''' </summary>
+    Private Shared Function StartServer(ByVal mode As String, ByVal work As String, ByVal address As String, ByVal output As List(Of String)) As Process
+        Dim server As Process = StartProgram("PrintServer.exe", String.Format("{0} ""{1}"" ""{2}"" {3}", mode, Path.Combine(work, "tasks.tsv"), work, address))
+        AddHandler server.OutputDataReceived, Sub(sender, e)
+                                                  SyncLock output
+                                                      If e.Data IsNot Nothing Then output.Add(e.Data)
+                                                  End SyncLock
+                                              End Sub
+        server.BeginOutputReadLine()
+        Return server
+    End Function
+
+    Private Shared Function Confirmed(ByVal output As List(Of String), ByVal id As String) As Boolean
+        SyncLock output
+            Return output.Any(Function(line) line.StartsWith("Confirmed: ") AndAlso line.Contains("""QUEUE_ID"":""" & id & """"))
+        End SyncLock
+    End Function
+
+    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
+        For i As Integer = 1 To 60
+            If condition() Then Return True
+            Thread.Sleep(1000)
+        Next
+        Return False
+    End Function
+
+    Private Shared Function PdfShows(ByVal id As String) As Boolean
+        Dim pdfFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Return WaitFor(Function() Directory.Exists(pdfFolder) AndAlso Directory.GetFiles(pdfFolder, "*.pdf").Any(
+                           Function(pdf) Process.Start(New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}).StandardOutput.ReadToEnd().Contains("Code: N" & id)))
+    End Function
+
     <Fact>
     Public Sub PrintsQueuedTaskWithLabelFromServerAndConfirmsIt()
         Dim taskId As String = CStr(DateTime.Now.Ticks Mod 1000000000)
-        ' Digits only: the PDF's text turns letter pairs such as "ff" into ligatures.
-        Dim marker As String = "N" & taskId
-        Dim work As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), marker)).FullName
-        File.WriteAllText(Path.Combine(work, "test.mrt#1.0"), "Code: {CODE}")
-        File.WriteAllText(Path.Combine(work, "tasks.tsv"), "QUEUE_ID" & vbTab & "QUEUE_PRINTER" & vbTab & "QUEUE_LABEL" & vbTab & "QUEUE_PRINTTIMES" & vbTab & "QUEUE_LANDSCAPE" & vbTab & "QUEUE_DATA" & vbLf &
-                          taskId & vbTab & Printer & vbTab & "test.mrt" & vbTab & "1" & vbTab & "False" & vbTab & "<NewDataSet><Data><CODE>" & marker & "</CODE></Data></NewDataSet>" & vbLf)
+        Dim work As String = WriteTasks({taskId}, {"test.mrt"})
         If Directory.Exists(Path.Combine(BaseDir, "Reports")) Then Directory.Delete(Path.Combine(BaseDir, "Reports"), True)
 
-        Dim server As Process = StartProgram("PrintServer.exe", String.Format("mq ""{0}"" ""{1}"" localhost", Path.Combine(work, "tasks.tsv"), work))
+        Dim output As New List(Of String)
+        Dim server As Process = StartServer("mq", work, "localhost", output)
         Dim worker As Process = Nothing
         Try
-            Dim confirmed As New ManualResetEvent(False)
-            AddHandler server.OutputDataReceived, Sub(s, e)
-                                                      If e.Data IsNot Nothing AndAlso e.Data.Contains("""QUEUE_ID"":""" & taskId & """") Then confirmed.Set()
-                                                  End Sub
-            server.BeginOutputReadLine()
             worker = StartProgram("MQPrintClientProcess.exe", "")
-            Assert.True(confirmed.WaitOne(60000), "no confirmation of the task")
+            Assert.True(WaitFor(Function() Confirmed(output, taskId)), "no confirmation of the task")
             Assert.True(File.Exists(Path.Combine(BaseDir, "Reports", "test.mrt#1.0")))
-
-            Dim pdfFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
-            Dim printed As Boolean = False
-            For i As Integer = 1 To 30
-                For Each pdf As String In If(Directory.Exists(pdfFolder), Directory.GetFiles(pdfFolder, "*.pdf"), New String() {})
-                    Dim text As Process = Process.Start(New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-                    If text.StandardOutput.ReadToEnd().Contains("Code: " & marker) Then printed = True
-                Next
-                If printed Then Exit For
-                Thread.Sleep(1000)
-            Next
-            Assert.True(printed, "no PDF shows the task's data")
+            Assert.True(PdfShows(taskId), "no PDF shows the task's data")
         Finally
             server.Kill()
             If worker IsNot Nothing Then worker.Kill()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ApiModePrintsTheTasksOfOnePassAndConfirmsThem()
+        Dim first As Long = DateTime.Now.Ticks Mod 1000000000
+        Dim ids() As String = {CStr(first), CStr(first + 1), CStr(first + 2)}
+        ' The third task's label is not on the server: with IgnorePrintFail (the default) it is
+        ' passed over and not confirmed.
+        Dim work As String = WriteTasks(ids, {"test.mrt", "test.mrt", "missing.mrt"})
+        If Directory.Exists(Path.Combine(BaseDir, "Reports")) Then Directory.Delete(Path.Combine(BaseDir, "Reports"), True)
+        Dim configFile As String = Path.Combine(BaseDir, "Application.config")
+        Dim original As String = File.ReadAllText(configFile)
+        Dim port As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        port.Start()
+        Dim address As String = "http://127.0.0.1:" & CType(port.LocalEndpoint, Net.IPEndPoint).Port
+        port.Stop()
+        Dim config As New ApplicationConfig()
+        config.UseAPI = True
+        config.APIHost = address
+        config.SaveData()
+
+        Dim output As New List(Of String)
+        Dim server As Process = StartServer("api", work, address & "/", output)
+        Try
+            Thread.Sleep(1000)
+            Assert.True(StartProgram("MQPrintClientProcess.exe", "").WaitForExit(60000), "the API pass did not end")
+            Assert.True(WaitFor(Function() Confirmed(output, ids(0)) AndAlso Confirmed(output, ids(1))), "the tasks were not confirmed")
+            Assert.False(Confirmed(output, ids(2)))
+            Assert.True(File.Exists(Path.Combine(BaseDir, "Reports", "test.mrt#1.0")))
+            Assert.True(PdfShows(ids(0)) AndAlso PdfShows(ids(1)), "no PDF shows the tasks' data")
+        Finally
+            server.Kill()
+            File.WriteAllText(configFile, original)
         End Try
     End Sub
 

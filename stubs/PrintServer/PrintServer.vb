@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Net
 Imports System.Text
 Imports System.Threading
 Imports System.Web.Script.Serialization
@@ -11,7 +12,12 @@ Imports RabbitMQ.Client.Events
 ''' separated file whose header names the QUEUE_* columns) as JSON to exchange searching.mqprint
 ''' with the printer's name as routing key, answers the label requests of exchange
 ''' searching.mqprint.label from the label folder (files named label#version), and prints each
-''' confirmation it receives. It runs until it is ended.
+''' confirmation it receives.
+''' PrintServer api TASKFILE LABELFOLDER PREFIX serves the same on HTTP at PREFIX (for example
+''' http://127.0.0.1:8090/), as API mode asks for it: GET queue?printer=P... the tasks for those
+''' printers not yet confirmed, GET label?name=L the label's row (FILEID, FILEVERSION), GET file?id=F
+''' the label file's bytes (tables as DataSet XML with their schema), POST confirm (id, ip, host)
+''' marks a task confirmed. It runs until it is ended.
 ''' </summary>
 Module PrintServer
     Private ReadOnly Json As New JavaScriptSerializer()
@@ -21,6 +27,7 @@ Module PrintServer
         Dim tasks As DataTable = ReadTasks(args(1))
         LabelFolder = args(2)
         If args(0) = "mq" Then RunMQ(tasks, args(3))
+        If args(0) = "api" Then RunApi(tasks, args(3))
         Thread.Sleep(Timeout.Infinite)
     End Sub
 
@@ -85,6 +92,51 @@ Module PrintServer
             Console.WriteLine("Published task {0} for {1}", row("QUEUE_ID"), printer)
         Next
     End Sub
+
+    Sub RunApi(ByVal tasks As DataTable, ByVal prefix As String)
+        Dim listener As New HttpListener()
+        listener.Prefixes.Add(prefix)
+        listener.Start()
+        Dim confirmed As New HashSet(Of String)
+        While True
+            Dim context As HttpListenerContext = listener.GetContext()
+            Dim query As Specialized.NameValueCollection = context.Request.QueryString
+            Dim answer() As Byte = {}
+            Select Case context.Request.Url.Segments.Last().Trim("/"c)
+                Case "queue"
+                    Dim printers() As String = If(query.GetValues("printer"), New String() {})
+                    Dim waiting As DataTable = tasks.Clone()
+                    For Each row As DataRow In tasks.Rows
+                        If printers.Contains(CStr(row("QUEUE_PRINTER"))) AndAlso Not confirmed.Contains(CStr(row("QUEUE_ID"))) Then waiting.ImportRow(row)
+                    Next
+                    answer = TableXml(waiting)
+                Case "label"
+                    Dim table As New DataTable("Label")
+                    table.Columns.Add("FILEID")
+                    table.Columns.Add("FILEVERSION")
+                    Dim file As String = FindLabel(query("name"))
+                    If file IsNot Nothing Then table.Rows.Add(Path.GetFileName(file), file.Substring(file.LastIndexOf("#"c) + 1))
+                    answer = TableXml(table)
+                Case "file"
+                    answer = File.ReadAllBytes(Path.Combine(LabelFolder, Path.GetFileName(query("id"))))
+                Case "confirm"
+                    Dim form As Specialized.NameValueCollection = Web.HttpUtility.ParseQueryString(New StreamReader(context.Request.InputStream).ReadToEnd())
+                    confirmed.Add(form("id"))
+                    Console.WriteLine("Confirmed: " & Json.Serialize(New Dictionary(Of String, Object) From {{"QUEUE_ID", form("id")}, {"CLIENT", form("ip")}, {"HOSTNAME", form("host")}}))
+            End Select
+            context.Response.OutputStream.Write(answer, 0, answer.Length)
+            context.Response.Close()
+        End While
+    End Sub
+
+    Function TableXml(ByVal table As DataTable) As Byte()
+        Dim data As New DataSet()
+        data.Tables.Add(table)
+        Using writer As New StringWriter()
+            data.WriteXml(writer, XmlWriteMode.WriteSchema)
+            Return Encoding.UTF8.GetBytes(writer.ToString())
+        End Using
+    End Function
 
     ''' <summary>
     ''' Replies 13, name, 13, version, 13 and the file's bytes, or 15 when there is no such label.

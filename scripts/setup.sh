@@ -12,6 +12,8 @@ if [ -n "$missing" ]; then
 fi
 pgrep -x Xvfb >/dev/null || (Xvfb :99 >/dev/null 2>&1 &)
 $sudo rabbitmqctl -q status >/dev/null 2>&1 || $sudo rabbitmq-server -detached
+# The node registers with epmd some seconds after -detached returns; until then await_startup fails.
+for i in $(seq 60); do $sudo rabbitmqctl -q await_startup >/dev/null 2>&1 && break; sleep 1; done
 $sudo rabbitmqctl -q await_startup
 pgrep -x cupsd >/dev/null || $sudo cupsd
 until lpstat -r >/dev/null 2>&1; do sleep 0.5; done

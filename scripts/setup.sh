@@ -1,6 +1,7 @@
 #!/usr/bin/env bash
 # Installs from Debian's packages what the suite needs, starts what it runs against (an X display
-# :99, the RabbitMQ broker, cupsd with the cups-pdf printer PDF1) and builds every program into bin/.
+# :99, the RabbitMQ broker, cupsd with the cups-pdf printers PDF1 and PDF2) and builds every
+# program into bin/.
 set -e
 cd "$(dirname "$0")/.."
 sudo=$([ "$(id -u)" = 0 ] || echo sudo)
@@ -17,5 +18,5 @@ for i in $(seq 60); do $sudo rabbitmqctl -q await_startup >/dev/null 2>&1 && bre
 $sudo rabbitmqctl -q await_startup
 pgrep -x cupsd >/dev/null || $sudo cupsd
 until lpstat -r >/dev/null 2>&1; do sleep 0.5; done
-lpstat -p PDF1 >/dev/null 2>&1 || $sudo lpadmin -p PDF1 -v cups-pdf:/ -E -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd 2>/dev/null
+for p in PDF1 PDF2; do lpstat -p $p >/dev/null 2>&1 || $sudo lpadmin -p $p -v cups-pdf:/ -E -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd 2>/dev/null; done
 dotnet build SearchingSmartPrint.slnx -v q -nologo

@@ -243,6 +243,7 @@ Partial Public Class ProcessPrint
             '绑定消息接收后的事件委托
             printerChannel.BasicConsume(printer, False, consumer)
             '消息队列已绑定并设置好接收处理函数
+            SyncLock PrinterSyncObj
             If PrinterList.ContainsKey(printer) Then
                 Dim entity As MQueueEntity = PrinterList(printer)
                 If entity.Connection IsNot Nothing AndAlso entity.Connection.IsOpen Then
@@ -252,6 +253,7 @@ Partial Public Class ProcessPrint
             Else
                 PrinterList.Add(printer, New MQueueEntity(printer, printerConnection, printerChannel))
             End If
+            End SyncLock
             FileWrite.SaveFile(String.Format("{0} MQPrint QueueBinded!", printer), True, True, True)
 
 

@@ -7,7 +7,8 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class ProcessPrintTests
-    Private Const Printer As String = "PDF1"
+    ' The worker runs one consumer thread per printer; tasks alternate between the two.
+    Private Shared ReadOnly Printers() As String = {"PDF1", "PDF2"}
     Private ReadOnly BaseDir As String = AppDomain.CurrentDomain.BaseDirectory
 
     Private Shared Function StartProgram(ByVal file As String, ByVal args As String) As Process
@@ -24,7 +25,7 @@ Public Class ProcessPrintTests
     End Function
 
     ''' <summary>
-    ''' A task file with one task for the printer per id, and the label test.mrt#1.0. Each task's
+    ''' A task file with one task per id, for PDF1 and PDF2 in turn, and the label test.mrt#1.0. Each task's
     ''' data is N and its id, in digits only: the PDF's text turns letter pairs such as "ff" into
     ''' ligatures.
     ''' </summary>
@@ -33,7 +34,7 @@ Public Class ProcessPrintTests
         File.WriteAllText(Path.Combine(work, "test.mrt#1.0"), "Code: {CODE}")
         Dim lines As New List(Of String) From {String.Join(vbTab, "QUEUE_ID", "QUEUE_PRINTER", "QUEUE_LABEL", "QUEUE_PRINTTIMES", "QUEUE_LANDSCAPE", "QUEUE_DATA")}
         For i As Integer = 0 To ids.Length - 1
-            lines.Add(String.Join(vbTab, ids(i), Printer, labels(i), "1", "False", "<NewDataSet><Data><CODE>N" & ids(i) & "</CODE></Data></NewDataSet>"))
+            lines.Add(String.Join(vbTab, ids(i), Printers(i Mod 2), labels(i), "1", "False", "<NewDataSet><Data><CODE>N" & ids(i) & "</CODE></Data></NewDataSet>"))
         Next
         File.WriteAllLines(Path.Combine(work, "tasks.tsv"), lines)
         Return work
@@ -74,9 +75,10 @@ Public Class ProcessPrintTests
     End Function
 
     <Fact>
-    Public Sub PrintsQueuedTaskWithLabelFromServerAndConfirmsIt()
-        Dim taskId As String = CStr(DateTime.Now.Ticks Mod 1000000000)
-        Dim work As String = WriteTasks({taskId}, {"test.mrt"})
+    Public Sub PrintsQueuedTasksOfTwoPrintersWithLabelFromServerAndConfirmsThem()
+        Dim first As Long = DateTime.Now.Ticks Mod 1000000000
+        Dim ids() As String = {CStr(first), CStr(first + 1)}
+        Dim work As String = WriteTasks(ids, {"test.mrt", "test.mrt"})
         If Directory.Exists(Path.Combine(BaseDir, "Reports")) Then Directory.Delete(Path.Combine(BaseDir, "Reports"), True)
 
         Dim output As New List(Of String)
@@ -84,9 +86,9 @@ Public Class ProcessPrintTests
         Dim worker As Process = Nothing
         Try
             worker = StartProgram("MQPrintClientProcess.exe", "")
-            Assert.True(WaitFor(Function() Confirmed(output, taskId)), "no confirmation of the task")
+            Assert.True(WaitFor(Function() Confirmed(output, ids(0)) AndAlso Confirmed(output, ids(1))), "the tasks were not confirmed")
             Assert.True(File.Exists(Path.Combine(BaseDir, "Reports", "test.mrt#1.0")))
-            Assert.True(PdfShows(taskId), "no PDF shows the task's data")
+            Assert.True(PdfShows(ids(0)) AndAlso PdfShows(ids(1)), "no PDF shows the tasks' data")
         Finally
             server.Kill()
             If worker IsNot Nothing Then worker.Kill()

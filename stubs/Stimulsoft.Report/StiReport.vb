@@ -10,6 +10,8 @@ Namespace Stimulsoft.Report
     Public Class StiReport
         Implements IDisposable
 
+        ' Mono's printing is not thread-safe: jobs from the printers' threads print one at a time.
+        Private Shared ReadOnly PrintLock As New Object
         Private template As String = ""
         Private ReadOnly pages As New List(Of String)
         Public ReadOnly Property BusinessObjectsStore As New Dictionary(Of String, Object)
@@ -46,16 +48,18 @@ Namespace Stimulsoft.Report
         Public Sub Print(ByVal showPrintDialog As Boolean, ByVal settings As PrinterSettings)
             Dim toPrint As List(Of String) = If(pages.Count > 0, pages, New List(Of String) From {template})
             Dim index As Integer = 0
-            Using doc As New PrintDocument(), font As New Font(FontFamily.GenericMonospace, 10)
-                doc.PrinterSettings = settings
-                doc.DefaultPageSettings.Landscape = settings.DefaultPageSettings.Landscape
-                AddHandler doc.PrintPage, Sub(sender, e)
-                                              e.Graphics.DrawString(toPrint(index), font, Brushes.Black, e.MarginBounds)
-                                              index += 1
-                                              e.HasMorePages = index < toPrint.Count
-                                          End Sub
-                doc.Print()
-            End Using
+            SyncLock PrintLock
+                Using doc As New PrintDocument(), font As New Font(FontFamily.GenericMonospace, 10)
+                    doc.PrinterSettings = settings
+                    doc.DefaultPageSettings.Landscape = settings.DefaultPageSettings.Landscape
+                    AddHandler doc.PrintPage, Sub(sender, e)
+                                                  e.Graphics.DrawString(toPrint(index), font, Brushes.Black, e.MarginBounds)
+                                                  index += 1
+                                                  e.HasMorePages = index < toPrint.Count
+                                              End Sub
+                    doc.Print()
+                End Using
+            End SyncLock
         End Sub
 
         Public Sub ClearAllStates()

@@ -25,9 +25,9 @@ Public Class ProcessPrintTests
     End Function
 
     ''' <summary>
-    ''' A task file with one task per id, for PDF1 and PDF2 in turn, and the label test.mrt#1.0. Each task's
-    ''' data is N and its id, in digits only: the PDF's text turns letter pairs such as "ff" into
-    ''' ligatures.
+    ''' A task file with one task per id, for PDF1 and PDF2 in turn, and the label test.mrt#1.0.
+    ''' Each task's data is N and its id, in digits only: the PDF's text turns letter pairs such as
+    ''' "ff" into ligatures.
     ''' </summary>
     Private Shared Function WriteTasks(ByVal ids() As String, ByVal labels() As String) As String
         Dim work As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "tasks" & ids(0))).FullName

@@ -225,8 +225,13 @@ Public Class StandartService
         If pList.Count > 0 Then
             MQLogger.LogMessage("Begin Release " + pList.Count.ToString() + " Resource.....")
             For Each id As Int32 In pList
-                Dim proc As Process = Process.GetProcessById(id)
-                StopProcess(proc)
+                ' A process that has ended since it was listed is passed over.
+                Try
+                    Dim proc As Process = Process.GetProcessById(id)
+                    StopProcess(proc)
+                Catch e As Exception
+
+                End Try
             Next
             MQLogger.LogMessage("Release " + pList.Count.ToString() + " Resource Sucessful.....")
         End If

@@ -27,8 +27,8 @@ Public Class ctrlStartSetting
         If objold.StartMode <> objSystem.StartMode Then
             Dim ps As Process() = System.Diagnostics.Process.GetProcesses()
             For Each p As Process In ps
-                ' Only the first matching process is handled. Exit For runs whether the user
-                ' answers Yes or No.
+                ' Only the first matching process is handled. No leaves everything as it was and
+                ' saves nothing.
                 If p.ProcessName.ToUpper().Trim() = My.Settings.ProcessName.ToUpper().Trim() Then
 
                     Dim res As DialogResult = MessageBox.Show("现在打印程序正在运行,是否要关闭程序更新配置", "提示", MessageBoxButtons.YesNo)
@@ -41,13 +41,17 @@ Public Class ctrlStartSetting
                         Else
                             p.Kill()
                         End If
+                    Else
+                        Cursor = Cursors.Default
+                        Return
                     End If
                     Exit For
                 End If
             Next
 
             ' Here a registered service counts as running. On Yes, MQPrintClientService.exe beside
-            ' this executable uninstalls it, and WaitForExit blocks the UI until that ends.
+            ' this executable uninstalls it, and WaitForExit blocks the UI until that ends. No
+            ' saves nothing.
             Dim sc As ServiceController() = ServiceController.GetServices()
             For Each s As ServiceController In sc
                 If s.ServiceName.ToUpper().Trim() = My.Settings.ServiceName.ToUpper().Trim() Then
@@ -61,6 +65,9 @@ Public Class ctrlStartSetting
                         inProc.StartInfo.FileName = filePath
                         inProc.Start()
                         inProc.WaitForExit()
+                    Else
+                        Cursor = Cursors.Default
+                        Return
                     End If
                     Exit For
                 End If
@@ -91,8 +98,8 @@ Public Class ctrlStartSetting
                         Dim iCount As Integer = 0
                         ' Polls once a second, at most 60 times (iCount 0 to 59). A Running
                         ' service is stopped and waited on for up to another 60 polls. The loop
-                        ' ends once Stopped is seen, so the save leaves the service stopped rather
-                        ' than running.
+                        ' ends once Stopped is seen, and the service is then started, so that it
+                        ' runs with the saved settings.
                         While iCount <= 59
                             s.Refresh()
                             System.Threading.Thread.Sleep(1000)
@@ -118,6 +125,7 @@ Public Class ctrlStartSetting
                             End If
                             iCount = iCount + 1
                         End While
+                        s.Start()
                         Exit For
                     End If
 
@@ -242,12 +250,14 @@ Public Class ctrlStartSetting
     ''' </summary>
     Private Sub ChangAutoMode(bl As Boolean)
         Dim regLM As RegistryKey = Registry.LocalMachine
-        If bl Then
-            regLM.OpenSubKey("SYSTEM\CurrentControlSet\Services", True).CreateSubKey(My.Settings.ServiceName.ToUpper().Trim()).SetValue("Start", 2, RegistryValueKind.DWord)
+        Using services As RegistryKey = regLM.OpenSubKey("SYSTEM\CurrentControlSet\Services", True), service As RegistryKey = services.CreateSubKey(My.Settings.ServiceName.ToUpper().Trim())
+            If bl Then
+                service.SetValue("Start", 2, RegistryValueKind.DWord)
 
-        Else
-            regLM.OpenSubKey("SYSTEM\CurrentControlSet\Services", True).CreateSubKey(My.Settings.ServiceName.ToUpper().Trim()).SetValue("Start", 3, RegistryValueKind.DWord)
-        End If
+            Else
+                service.SetValue("Start", 3, RegistryValueKind.DWord)
+            End If
+        End Using
     End Sub
 
 

@@ -42,6 +42,7 @@ Public Class frm_Main
     End Sub
 
     Private Sub frm_Main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-
+        ' A panel that a visit replaces is disposed, so its handles are not kept.
+        AddHandler conMain.Panel2.ControlRemoved, Sub(s, ev) ev.Control.Dispose()
     End Sub
 End Class

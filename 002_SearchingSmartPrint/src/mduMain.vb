@@ -18,7 +18,7 @@ Module mduMain
 
 
     Private Sub CurrentDomain_UnhandledException(ByVal sender As Object, ByVal e As UnhandledExceptionEventArgs)
-        MessageBox.Show(e.ToString)
+        MessageBox.Show(e.ExceptionObject.ToString)
     End Sub
 
     Private Sub Application_ThreadException(ByVal sender As Object, ByVal e As System.Threading.ThreadExceptionEventArgs)

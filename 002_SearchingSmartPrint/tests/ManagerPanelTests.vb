@@ -68,19 +68,28 @@ Public Class ManagerPanelTests
         Try
             ShowPanel(panel, Sub()
                                  Dim config As ApplicationConfig = Find(Of PropertyGrid)(panel, "pgSetting").SelectedObject
+                                 Dim save As Action(Of String) = Sub(password) WhileModal(Sub() Find(Of Button)(panel, "btnSave").PerformClick(),
+                                                                                          Sub(f)
+                                                                                              If TypeOf f Is frmUpdatePwd Then
+                                                                                                  Find(Of TextBox)(f, "txtPassword").Text = password
+                                                                                                  PressKey(Find(Of TextBox)(f, "txtPassword"), ChrW(13))
+                                                                                              End If
+                                                                                              f.Close()
+                                                                                          End Sub)
                                  config.MQServer = "changed-host"
-                                 For Each password As String In {"wrong", "fabrikam"}
-                                     WhileModal(Sub() Find(Of Button)(panel, "btnSave").PerformClick(),
-                                                Sub(f)
-                                                    If TypeOf f Is frmUpdatePwd Then
-                                                        Find(Of TextBox)(f, "txtPassword").Text = password
-                                                        PressKey(Find(Of TextBox)(f, "txtPassword"), ChrW(13))
-                                                    End If
-                                                    f.Close()
-                                                End Sub)
-                                     If password = "wrong" Then Assert.Equal("localhost", New ApplicationConfig().MQServer)
-                                 Next
+                                 save("wrong")
+                                 Assert.Equal("localhost", New ApplicationConfig().MQServer)
+                                 save("fabrikam")
                                  Assert.Equal("changed-host", New ApplicationConfig().MQServer)
+
+                                 ' The password is a setting: once it is changed, the old one is refused.
+                                 config.SettingPassword = BitConverter.ToString(Security.Cryptography.SHA256.Create().ComputeHash(Text.Encoding.UTF8.GetBytes("OTHER"))).Replace("-", "").ToLower()
+                                 config.SaveData()
+                                 config.MQServer = "other-host"
+                                 save("fabrikam")
+                                 Assert.Equal("changed-host", New ApplicationConfig().MQServer)
+                                 save(" other ")
+                                 Assert.Equal("other-host", New ApplicationConfig().MQServer)
                              End Sub)
         Finally
             File.WriteAllText(ConfigFile, original)

@@ -69,6 +69,19 @@ Public NotInheritable Class ApplicationConfig
         End Set
     End Property
 
+    ''' <summary>
+    ''' The SHA-256, in hex, of the upper-case password that the manager asks for before it saves.
+    ''' </summary>
+    <Category("服务")> <Description("设置密码")> <Browsable(False)>
+    Public Property SettingPassword() As String
+        Get
+            Return CStr(Me.pConfig.GetValue("SettingPassword", "ade40b44fa151f9aeb645b9330e4d11298ee7d4fc5137c465a05065e47c617de"))
+        End Get
+        Set(ByVal value As String)
+            Me.pConfig.UpdateValue("SettingPassword", value)
+        End Set
+    End Property
+
     <DataMember()> <Category("服务")> <Description("WCF端口")> <DefaultValue(9100)>
     Public Property ManagementPort() As Integer
         Get

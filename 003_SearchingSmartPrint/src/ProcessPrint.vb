@@ -153,14 +153,21 @@ Partial Public Class ProcessPrint
 
 
                     '//判断是否存在标签更新队列
-                    LabelUpdateQueueDeclare()
+                    ' A broker that cannot be reached is tried again on the next pass.
+                    Try
+                        LabelUpdateQueueDeclare()
+                    Catch ex As Exception
+                        FileWrite.SaveFile(String.Format("label queue with ex - {0}", ex.Message), True, True, True)
+                    End Try
 
                     If IsDetailLog Then
                         FileWrite.SaveFile(GetProcessInfo(), False, True, True)
                     End If
 
                     ' Removing entries while enumerating the dictionary would throw, so the
-                    ' loop walks a snapshot of the keys instead.
+                    ' loop walks a snapshot of the keys instead. The consumer threads change
+                    ' the dictionary too, so it is read and changed under PrinterSyncObj.
+                    SyncLock PrinterSyncObj
                     Dim keys() As String = PrinterList.Keys.ToArray
                     For Each key As String In keys
                         If PrinterList.ContainsKey(key) Then
@@ -177,6 +184,7 @@ Partial Public Class ProcessPrint
                             PrinterQueueThread.Start(strPrinterName)
                         End If
                     Next
+                    End SyncLock
                     ' New printers and dropped consumers are picked up about once a minute.
                     ' RunTime is checked once per pass, so the process can stop up to 60 s
                     ' late.
@@ -259,9 +267,11 @@ Partial Public Class ProcessPrint
 
         Catch ex As Exception
 
+            SyncLock PrinterSyncObj
             If PrinterList.ContainsKey(printer) Then
                 PrinterList.Remove(printer)
             End If
+            End SyncLock
             If printerConnection IsNot Nothing AndAlso printerConnection.IsOpen Then
                 printerConnection.Close()
             End If
@@ -335,19 +345,24 @@ Partial Public Class ProcessPrint
                                             Next
                                         End If
                                     Catch exPrint As Exception
-                                        ' On failure the template is reloaded from its file
-                                        ' and printed once more. If that also fails, the whole
-                                        ' cache is cleared so later jobs reload their
-                                        ' templates. Neither failure reaches the outer Catch,
-                                        ' so the job still ends as printed.
+                                        ' On failure the template is reloaded from its file,
+                                        ' rendered with the same table and printed once more.
+                                        ' If that also fails, the whole cache is cleared so
+                                        ' later jobs reload their templates, and the failure
+                                        ' goes on to the outer Catch.
                                         PrintTaskDetail.AppendLine(FileWrite.GetPrinterLogContent(Printer, exPrint.ToString()))
                                         Try
                                             PrintLabelReportEntity.LabelData = New reportStimu(PrintLabelReportEntity.LabelVersion, PrintLabelReportEntity.LabelName, PrintLabelReportEntity.LabelPath)
-                                            PrintLabelReportEntity.LabelData.Report.Clone().Print(False, PrinterSettings)
+                                            Using repRetry As Stimulsoft.Report.StiReport = PrintLabelReportEntity.LabelData.Report.Clone()
+                                                repRetry.RegBusinessObject("Data", "Data", Dt)
+                                                repRetry.Render(False)
+                                                repRetry.Print(False, PrinterSettings)
+                                            End Using
 
                                         Catch exRetry As Exception
                                             If IsDetailLog Then PrintTaskDetail.AppendLine(FileWrite.GetPrinterLogContent(Printer, "Exception at Report Print" & exRetry.Message & "Report Dictionary Clear"))
                                             PrintReportsDict.Clear()
+                                            Throw
                                         End Try
 
                                     Finally
@@ -548,9 +563,12 @@ Partial Public Class ProcessPrint
                     Dim jsonStr As String = pis.Serialize(body)
                     ' The request goes to the label exchange with the exchange name as routing
                     ' key.
-                    kettleChannel.BasicPublish(ExchangeQueueLabelName, ExchangeQueueLabelName, Nothing, System.Text.Encoding.UTF8.GetBytes(jsonStr))
-                    kettleChannel.Close()
-                    If connectionneedclose Then kettleConnection.Close()
+                    Try
+                        kettleChannel.BasicPublish(ExchangeQueueLabelName, ExchangeQueueLabelName, Nothing, System.Text.Encoding.UTF8.GetBytes(jsonStr))
+                    Finally
+                        If kettleChannel.IsOpen Then kettleChannel.Close()
+                        If connectionneedclose AndAlso kettleConnection.IsOpen Then kettleConnection.Close()
+                    End Try
                     ' Polls the cache for up to 5 s (50 × 100 ms) while still holding the
                     ' lock. Other label requests wait, and so does LabelUpdateQueueDeclare in
                     ' the main loop. After that the newest matching file on disk is used,

@@ -70,11 +70,12 @@ Public Class XMLDataSetConvert
         Dim writer As XmlTextWriter = Nothing
         Try
             stream = New MemoryStream()
-            writer = New XmlTextWriter(stream, Encoding.Unicode)
+            ' No byte-order mark, so the returned string starts with the document itself.
+            writer = New XmlTextWriter(stream, New UnicodeEncoding(False, False))
             ' A Nothing DataSet throws here and the method returns an empty string.
             xmlDS.WriteXml(writer)
 
-            ' Encoding.Unicode is UTF-16, two bytes per character, so a 10-character document
+            ' UnicodeEncoding is UTF-16, two bytes per character, so a 10-character document
             ' gives 20 bytes, decoded below with UnicodeEncoding.
             Dim count As Integer = CInt(stream.Length)
             Dim arr As Byte() = New [Byte](count - 1) {}

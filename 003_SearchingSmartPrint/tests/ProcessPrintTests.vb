@@ -60,8 +60,8 @@ Public Class ProcessPrintTests
         End SyncLock
     End Function
 
-    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
-        For i As Integer = 1 To 60
+    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 60) As Boolean
+        For i As Integer = 1 To seconds
             If condition() Then Return True
             Thread.Sleep(1000)
         Next
@@ -93,6 +93,60 @@ Public Class ProcessPrintTests
             server.Kill()
             If worker IsNot Nothing Then worker.Kill()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub MQModeBindsThePrintersOnTheNextPassWhenTheBrokerWasUnreachable()
+        Dim first As Long = DateTime.Now.Ticks Mod 1000000000
+        Dim ids() As String = {CStr(first), CStr(first + 1)}
+        Dim work As String = WriteTasks(ids, {"test.mrt", "test.mrt"})
+        Dim configFile As String = Path.Combine(BaseDir, "Application.config")
+        Dim original As String = File.ReadAllText(configFile)
+        ' The worker reaches the broker through a port of its own, which is closed on its first pass.
+        Dim forwarder As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        forwarder.Start()
+        Dim port As Integer = CType(forwarder.LocalEndpoint, Net.IPEndPoint).Port
+        forwarder.Stop()
+        Dim config As New ApplicationConfig()
+        config.MQPort = port
+        config.SaveData()
+
+        Dim output As New List(Of String)
+        Dim server As Process = StartServer("mq", work, "localhost", output)
+        Dim worker As Process = StartProgram("MQPrintClientProcess.exe", "")
+        Try
+            Thread.Sleep(5000)
+            forwarder = New Net.Sockets.TcpListener(Net.IPAddress.Loopback, port)
+            forwarder.Start()
+            Dim forward As New Thread(Sub()
+                                          Try
+                                              While True
+                                                  Dim client As Net.Sockets.TcpClient = forwarder.AcceptTcpClient()
+                                                  Dim broker As New Net.Sockets.TcpClient("localhost", 5672)
+                                                  client.GetStream().CopyToAsync(broker.GetStream())
+                                                  broker.GetStream().CopyToAsync(client.GetStream())
+                                              End While
+                                          Catch ex As Net.Sockets.SocketException
+                                          End Try
+                                      End Sub) With {.IsBackground = True}
+            forward.Start()
+            Assert.True(WaitFor(Function() Confirmed(output, ids(0)) AndAlso Confirmed(output, ids(1)), 90), "the tasks were not confirmed")
+        Finally
+            forwarder.Stop()
+            server.Kill()
+            If Not worker.HasExited Then worker.Kill()
+            File.WriteAllText(configFile, original)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DataSetTurnsIntoXmlThatReadsBack()
+        Dim data As New DataSet()
+        data.Tables.Add("Data").Columns.Add("CODE")
+        data.Tables(0).Rows.Add("N1")
+        Dim xml As String = XMLDataSetConvert.ConvertDataSetToXML(data)
+        Assert.StartsWith("<NewDataSet>", xml, StringComparison.Ordinal)
+        Assert.Equal("N1", XMLDataSetConvert.ConvertXMLToDataSet(xml).Tables(0).Rows(0)("CODE"))
     End Sub
 
     <Fact>

@@ -126,7 +126,7 @@ Public Class ProcessPrintTests
                                                   client.GetStream().CopyToAsync(broker.GetStream())
                                                   broker.GetStream().CopyToAsync(client.GetStream())
                                               End While
-                                          Catch ex As Net.Sockets.SocketException
+                                          Catch ex As Exception
                                           End Try
                                       End Sub) With {.IsBackground = True}
             forward.Start()

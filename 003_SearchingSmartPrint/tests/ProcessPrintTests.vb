@@ -60,6 +60,16 @@ Public Class ProcessPrintTests
         End SyncLock
     End Function
 
+    ''' <summary>
+    ''' A loopback port that nothing listens on.
+    ''' </summary>
+    Private Shared Function FreePort() As Integer
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        FreePort = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        listener.Stop()
+    End Function
+
     Private Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 60) As Boolean
         For i As Integer = 1 To seconds
             If condition() Then Return True
@@ -103,12 +113,9 @@ Public Class ProcessPrintTests
         Dim configFile As String = Path.Combine(BaseDir, "Application.config")
         Dim original As String = File.ReadAllText(configFile)
         ' The worker reaches the broker through a port of its own, which is closed on its first pass.
-        Dim forwarder As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        forwarder.Start()
-        Dim port As Integer = CType(forwarder.LocalEndpoint, Net.IPEndPoint).Port
-        forwarder.Stop()
+        Dim forwarder As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, FreePort())
         Dim config As New ApplicationConfig()
-        config.MQPort = port
+        config.MQPort = CType(forwarder.LocalEndpoint, Net.IPEndPoint).Port
         config.SaveData()
 
         Dim output As New List(Of String)
@@ -116,7 +123,6 @@ Public Class ProcessPrintTests
         Dim worker As Process = StartProgram("MQPrintClientProcess.exe", "")
         Try
             Thread.Sleep(5000)
-            forwarder = New Net.Sockets.TcpListener(Net.IPAddress.Loopback, port)
             forwarder.Start()
             Dim forward As New Thread(Sub()
                                           Try
@@ -159,10 +165,7 @@ Public Class ProcessPrintTests
         If Directory.Exists(Path.Combine(BaseDir, "Reports")) Then Directory.Delete(Path.Combine(BaseDir, "Reports"), True)
         Dim configFile As String = Path.Combine(BaseDir, "Application.config")
         Dim original As String = File.ReadAllText(configFile)
-        Dim port As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        port.Start()
-        Dim address As String = "http://127.0.0.1:" & CType(port.LocalEndpoint, Net.IPEndPoint).Port
-        port.Stop()
+        Dim address As String = "http://127.0.0.1:" & FreePort()
         Dim config As New ApplicationConfig()
         config.UseAPI = True
         config.APIHost = address

@@ -27,7 +27,7 @@ Partial Class frm_WinForm
         Me.btnStop = New System.Windows.Forms.Button()
         Me.btnExit = New System.Windows.Forms.Button()
         Me.txtLog = New System.Windows.Forms.TextBox()
-        Me.txtOption = New System.Windows.Forms.Button()
+        Me.btnOption = New System.Windows.Forms.Button()
         Me.SuspendLayout()
         '
         'btnStart
@@ -71,21 +71,21 @@ Partial Class frm_WinForm
         Me.txtLog.Size = New System.Drawing.Size(242, 183)
         Me.txtLog.TabIndex = 3
         '
-        'txtOption
+        'btnOption
         '
-        Me.txtOption.Location = New System.Drawing.Point(249, 12)
-        Me.txtOption.Name = "txtOption"
-        Me.txtOption.Size = New System.Drawing.Size(103, 27)
-        Me.txtOption.TabIndex = 4
-        Me.txtOption.Text = "Option"
-        Me.txtOption.UseVisualStyleBackColor = True
+        Me.btnOption.Location = New System.Drawing.Point(249, 12)
+        Me.btnOption.Name = "btnOption"
+        Me.btnOption.Size = New System.Drawing.Size(103, 27)
+        Me.btnOption.TabIndex = 4
+        Me.btnOption.Text = "Option"
+        Me.btnOption.UseVisualStyleBackColor = True
         '
         'frm_WinForm
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 12.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(361, 195)
-        Me.Controls.Add(Me.txtOption)
+        Me.Controls.Add(Me.btnOption)
         Me.Controls.Add(Me.txtLog)
         Me.Controls.Add(Me.btnExit)
         Me.Controls.Add(Me.btnStop)
@@ -104,5 +104,5 @@ Partial Class frm_WinForm
     Friend WithEvents btnStop As Windows.Forms.Button
     Friend WithEvents btnExit As Windows.Forms.Button
     Friend WithEvents txtLog As Windows.Forms.TextBox
-    Friend WithEvents txtOption As Windows.Forms.Button
+    Friend WithEvents btnOption As Windows.Forms.Button
 End Class

@@ -113,7 +113,7 @@ Public Class frm_WinForm
         StopServer()
     End Sub
 
-    Private Sub txtOption_Click(sender As Object, e As EventArgs) Handles txtOption.Click
+    Private Sub btnOption_Click(sender As Object, e As EventArgs) Handles btnOption.Click
 
         Dim objSetup As New frm_Main
         objSetup.Show()

@@ -75,7 +75,7 @@ Public Class AppStartTests
                                  Find(Of Button)(f, "btnStart").PerformClick()
                                  WaitFor(Function() Workers().Count = 1, "the worker runs after Start")
 
-                                 Find(Of Button)(f, "txtOption").PerformClick()
+                                 Find(Of Button)(f, "btnOption").PerformClick()
                                  Assert.Single(Application.OpenForms.OfType(Of frm_Main))
                                  Find(Of Button)(f, "btnExit").PerformClick()
                              End Sub)

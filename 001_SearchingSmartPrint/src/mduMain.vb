@@ -5,7 +5,7 @@ Imports System.Threading
 Imports System.Timers
 
 Module mduMain
-    Dim m As New Mutex()
+    Dim instanceMutex As Mutex
     Private oldServerDetectTimer As Timers.Timer
     <STAThread>
     Public Sub Main(ByVal args As String())
@@ -14,7 +14,7 @@ Module mduMain
             ' The "Global\" prefix makes the mutex visible across all sessions on the machine, so
             ' only one copy runs per workstation and not just per user. The module field keeps the
             ' owned mutex alive until the process exits.
-            m = New Mutex(True, "Global\MQPrintClientApp", first)
+            instanceMutex = New Mutex(True, "Global\MQPrintClientApp", first)
             If first = True Then
                 AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf CurrentDomain_UnhandledException
                 ' This runs once right away, because the timer's first Elapsed comes only after
@@ -90,7 +90,7 @@ Module mduMain
         Dim appConfig As New ApplicationConfig()
         ' In service mode the startup shortcut is removed, so the app is not also launched at
         ' logon.
-        If appConfig.StartMode = StartType.SERVICE Then
+        If appConfig.StartMode = StartType.Service Then
             Dim startupPath As String = Environment.GetFolderPath(Environment.SpecialFolder.Startup) & "\MQPrintClientApp.lnk"
             Dim startfileobj As New FileInfo(startupPath)
             If startfileobj.Exists Then
@@ -150,18 +150,18 @@ Module mduMain
     Private Sub AppRunning(ByVal args As String())
         ' A command-line argument overrides the configured start mode.
         If (args.Length > 0) Then
-            Dim str2 As String = args(0).ToUpper.Trim()
-            If (str2 = "TRAYAPP") Then
+            Dim command As String = args(0).ToUpper.Trim()
+            If (command = "TRAYAPP") Then
                 ' The handler and the visual styles must be set before Application.Run creates the
                 ' first form.
                 AddHandler Application.ThreadException, AddressOf Application_ThreadException
                 Application.EnableVisualStyles()
                 Application.Run(New frm_Tray)
-            ElseIf (str2 = "WINFORM") Then
+            ElseIf (command = "WINFORM") Then
                 AddHandler Application.ThreadException, AddressOf Application_ThreadException
                 Application.EnableVisualStyles()
                 Application.Run(New frm_WinForm)
-            ElseIf ((str2 = "?") OrElse (str2 = "H")) Then
+            ElseIf ((command = "?") OrElse (command = "H")) Then
                 Dim builder As New Text.StringBuilder()
                 builder.AppendLine("Possible keys:")
                 builder.AppendLine()
@@ -192,7 +192,7 @@ Module mduMain
                     AddHandler Application.ThreadException, AddressOf Application_ThreadException
                     Application.EnableVisualStyles()
                     Application.Run(New frm_WinForm)
-                Case StartType.SERVICE
+                Case StartType.Service
                     Dim serviceExist As Boolean = False
                     For Each val As ServiceController In ServiceController.GetServices()
                         If val.ServiceName.ToUpper().Trim() = My.Settings.ServiceName.ToUpper().Trim() Then

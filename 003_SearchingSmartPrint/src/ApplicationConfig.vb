@@ -52,7 +52,7 @@ Public NotInheritable Class ApplicationConfig
     <DataMember()> <Category("服务")> <Description("启动模式")> <Browsable(False)> <DefaultValue(GetType(StartType), "2")>
     Public Property StartMode() As StartType
         Get
-            Return CInt(Me.pConfig.GetValue("StartMode", Integer.Parse(CStr(StartType.Service))))
+            Return CInt(Me.pConfig.GetValue("StartMode", StartType.Service))
         End Get
         Set(ByVal value As StartType)
             Me.pConfig.UpdateValue("StartMode", CStr(CInt(value)))

@@ -124,8 +124,6 @@ Partial Public Class ProcessPrint
     Private Sub ServerThreadStart()
         Console.WriteLine("ServerThreadStart")
 
-        Dim mName As String = Me.GetType().ToString & "." & System.Reflection.MethodBase.GetCurrentMethod().Name
-
         Try
             HostNameStr = Dns.GetHostName()
             Dim ipadrlist As IPHostEntry = Dns.GetHostEntry(Dns.GetHostName())
@@ -487,9 +485,9 @@ Partial Public Class ProcessPrint
                 ' The file name carries the version, so an existing file for that name and
                 ' version is never rewritten, and a new version gets its own file.
                 If (System.IO.File.Exists(bufferfilename) = False) Then
-                    Dim td(bodyByte.Length - index - 1) As Byte
-                    Array.Copy(bodyByte, index, td, 0, td.Length)
-                    System.IO.File.WriteAllBytes(bufferfilename, td)
+                    Dim fileBytes(bodyByte.Length - index - 1) As Byte
+                    Array.Copy(bodyByte, index, fileBytes, 0, fileBytes.Length)
+                    System.IO.File.WriteAllBytes(bufferfilename, fileBytes)
                 End If
             ElseIf bodyByte(0) = 14 Then
                 '// rabbitmq copy file exception
@@ -542,32 +540,32 @@ Partial Public Class ProcessPrint
                     '发送get标签的消息
                     FileWrite.SaveFile("Request Label", printer, True, True)
                     Console.WriteLine(printer & "-" & DateTime.Now.ToString("yyyy/MM/dd hh: mm:ss") & "-Request Label")
-                    Dim kettleConnection As IConnection = Nothing
+                    Dim requestConnection As IConnection = Nothing
                     Dim connectionneedclose As Boolean = False
                     If PrinterList.ContainsKey(printer) Then
-                        kettleConnection = PrinterList(printer).Connection
+                        requestConnection = PrinterList(printer).Connection
                     Else
                         ' A printer with no bound entry gets a temporary connection, which is
                         ' closed once the request is published.
-                        kettleConnection = factory.CreateConnection(String.Format("{0}-{1}", printer, label))
+                        requestConnection = factory.CreateConnection(String.Format("{0}-{1}", printer, label))
                         connectionneedclose = True
                     End If
-                    Dim kettleChannel = kettleConnection.CreateModel()
+                    Dim requestChannel = requestConnection.CreateModel()
                     Dim body As New Dictionary(Of String, Object)
                     body.Add("PRINTER", printer)
                     body.Add("LABEL", label)
                     body.Add("QUEUE", mQueueLabelName)
                     body.Add("CLIENT", HostIPStr)
 
-                    Dim pis As System.Web.Script.Serialization.JavaScriptSerializer = New System.Web.Script.Serialization.JavaScriptSerializer()
-                    Dim jsonStr As String = pis.Serialize(body)
+                    Dim serializer As System.Web.Script.Serialization.JavaScriptSerializer = New System.Web.Script.Serialization.JavaScriptSerializer()
+                    Dim jsonStr As String = serializer.Serialize(body)
                     ' The request goes to the label exchange with the exchange name as routing
                     ' key.
                     Try
-                        kettleChannel.BasicPublish(ExchangeQueueLabelName, ExchangeQueueLabelName, Nothing, System.Text.Encoding.UTF8.GetBytes(jsonStr))
+                        requestChannel.BasicPublish(ExchangeQueueLabelName, ExchangeQueueLabelName, Nothing, System.Text.Encoding.UTF8.GetBytes(jsonStr))
                     Finally
-                        If kettleChannel.IsOpen Then kettleChannel.Close()
-                        If connectionneedclose AndAlso kettleConnection.IsOpen Then kettleConnection.Close()
+                        If requestChannel.IsOpen Then requestChannel.Close()
+                        If connectionneedclose AndAlso requestConnection.IsOpen Then requestConnection.Close()
                     End Try
                     ' Polls the cache for up to 5 s (50 × 100 ms) while still holding the
                     ' lock. Other label requests wait, and so does LabelUpdateQueueDeclare in
@@ -661,7 +659,7 @@ Partial Public Class ProcessPrint
     Private Function GetProcessInfo() As String
         Dim msgbuf As New System.Text.StringBuilder
         Try
-            Dim physicalMemoryUsage As Long = 0
+            Dim peakPagedMemorySize64 As Long = 0
             Dim peakWorkingSet64 As Long = 0
             Dim peakVirtualMemorySize64 As Long = 0
             Dim p As System.Diagnostics.Process = System.Diagnostics.Process.GetCurrentProcess
@@ -676,12 +674,11 @@ Partial Public Class ProcessPrint
                 msgbuf.AppendLine("privileged processor time:" & p.PrivilegedProcessorTime.ToString())
                 msgbuf.AppendLine("total processor time:" & p.TotalProcessorTime.ToString())
 
-                ' physicalMemoryUsage holds the peak paged size and is logged as that.
-                physicalMemoryUsage = p.PeakPagedMemorySize64
+                peakPagedMemorySize64 = p.PeakPagedMemorySize64
                 peakVirtualMemorySize64 = p.PeakVirtualMemorySize64
                 peakWorkingSet64 = p.PeakWorkingSet64
                 msgbuf.AppendLine("Peak physical memory usage of the process:" & peakWorkingSet64.ToString())
-                msgbuf.AppendLine("Peak paged memory usage of the process:" & physicalMemoryUsage.ToString())
+                msgbuf.AppendLine("Peak paged memory usage of the process:" & peakPagedMemorySize64.ToString())
                 msgbuf.AppendLine("Peak virtual memory usage of the process:" & peakVirtualMemorySize64.ToString())
 
                 msgbuf.AppendLine("-------------------------------------")

@@ -14,12 +14,12 @@ Partial Public Class ProcessPrint
     Private Sub MQPrintReceived(sender As Object, e As BasicDeliverEventArgs)
         Try
             Dim channel = DirectCast(sender, EventingBasicConsumer).Model
-            Dim pis As New System.Web.Script.Serialization.JavaScriptSerializer()
-            Dim data = pis.Deserialize(Of Dictionary(Of String, Object))(Encoding.UTF8.GetString(e.Body))
+            Dim serializer As New System.Web.Script.Serialization.JavaScriptSerializer()
+            Dim data = serializer.Deserialize(Of Dictionary(Of String, Object))(Encoding.UTF8.GetString(e.Body))
             Print(data)
             channel.BasicAck(e.DeliveryTag, False)
             Dim confirm As New Dictionary(Of String, Object) From {{"QUEUE_ID", data("QUEUE_ID")}, {"CLIENT", HostIPStr}, {"HOSTNAME", HostNameStr}}
-            channel.BasicPublish(ExchangeQueueConfirmName, String.Format("{0}-confirm", data("QUEUE_PRINTER")), Nothing, Encoding.UTF8.GetBytes(pis.Serialize(confirm)))
+            channel.BasicPublish(ExchangeQueueConfirmName, String.Format("{0}-confirm", data("QUEUE_PRINTER")), Nothing, Encoding.UTF8.GetBytes(serializer.Serialize(confirm)))
         Catch ex As Exception
             FileWrite.SaveFile(String.Format("MQPrint Received Exception with {0}", ex.Message), True, True, True)
         End Try

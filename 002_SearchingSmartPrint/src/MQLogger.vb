@@ -21,7 +21,7 @@ Public Class MQLogger
                 If Not IO.Directory.Exists(dirPath) Then
                     IO.Directory.CreateDirectory(dirPath)
                 End If
-                IO.File.AppendAllText(IO.Path.Combine(basePath, "Log", "MQClientService.log"), DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss") + " " + Message + Chr(13) + Chr(10))
+                IO.File.AppendAllText(IO.Path.Combine(basePath, "Log", "MQClientService.log"), DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss") + " " + Message + vbCrLf)
             End If
         Catch
         End Try

@@ -69,13 +69,13 @@ Public Class StandartService
         MQLogger.LogMessage("Single MQ Service Starting...")
         ' Looks in the Process subfolder first, then the base directory. The error names the first
         ' path tried.
-        Dim vbspath As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Process", ProcessName)
+        Dim processPath As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Process", ProcessName)
 
-        If (Not (System.IO.File.Exists(vbspath))) Then
+        If (Not (System.IO.File.Exists(processPath))) Then
 
-            Dim errpath As String = vbspath + "文件不存在!"
-            vbspath = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ProcessName)
-            If (Not (System.IO.File.Exists(vbspath))) Then
+            Dim errpath As String = processPath + "文件不存在!"
+            processPath = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ProcessName)
+            If (Not (System.IO.File.Exists(processPath))) Then
 
                 Throw (New Exception(errpath))   'explode hard for fastest notice
             End If
@@ -84,7 +84,7 @@ Public Class StandartService
 
         MQLogger.LogMessage("Begin Initialize: Listen Interval=" + listenval.ToString())
 
-        Dim proc As ProcessStartInfo = New ProcessStartInfo(vbspath)
+        Dim proc As ProcessStartInfo = New ProcessStartInfo(processPath)
 
         If (m_IsHidden) Then
             proc.WindowStyle = ProcessWindowStyle.Hidden

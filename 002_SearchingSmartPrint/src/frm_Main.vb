@@ -12,9 +12,9 @@ Public Class frm_Main
                 ' Each visit replaces Panel2's content with a new control, so panel state is not
                 ' kept between visits.
                 conMain.Panel2.Controls.Clear()
-                Dim ctrlDBSetting As New ctrlSetting
-                ctrlDBSetting.Dock = DockStyle.Fill
-                conMain.Panel2.Controls.Add(ctrlDBSetting)
+                Dim ctrlSetting As New ctrlSetting
+                ctrlSetting.Dock = DockStyle.Fill
+                conMain.Panel2.Controls.Add(ctrlSetting)
             Case "notePrintSetting"
                 conMain.Panel2.Controls.Clear()
                 Dim ctrlPrintSetting As New ctrlPrintSetting
@@ -27,9 +27,9 @@ Public Class frm_Main
                 conMain.Panel2.Controls.Add(ctrlDailySetting)
             Case "nodeStartSetting"
                 conMain.Panel2.Controls.Clear()
-                Dim ctrlStartclsSetting As New ctrlStartSetting
-                ctrlStartclsSetting.Dock = DockStyle.Fill
-                conMain.Panel2.Controls.Add(ctrlStartclsSetting)
+                Dim ctrlStartSetting As New ctrlStartSetting
+                ctrlStartSetting.Dock = DockStyle.Fill
+                conMain.Panel2.Controls.Add(ctrlStartSetting)
             Case "noteAbout"
                 conMain.Panel2.Controls.Clear()
                 Dim ctrlAbout As New ctrlAbout

@@ -35,10 +35,7 @@ Public Class ctrlStartSetting
                     If res = DialogResult.Yes Then
                         ' CloseMainWindow returns False when the process has no main window, as in
                         ' tray mode. Such a process is killed instead.
-                        Dim m_IsClose As Boolean = p.CloseMainWindow()
-                        If m_IsClose Then
-
-                        Else
+                        If Not p.CloseMainWindow() Then
                             p.Kill()
                         End If
                     Else

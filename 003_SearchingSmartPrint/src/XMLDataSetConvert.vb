@@ -78,9 +78,9 @@ Public Class XMLDataSetConvert
             ' UnicodeEncoding is UTF-16, two bytes per character, so a 10-character document
             ' gives 20 bytes, decoded below with UnicodeEncoding.
             Dim count As Integer = CInt(stream.Length)
-            Dim arr As Byte() = New [Byte](count - 1) {}
+            Dim arr As Byte() = New Byte(count - 1) {}
             ' Rewind first, because writing leaves the position at the end.
-            stream.Seek(0, SeekOrigin.[Begin])
+            stream.Seek(0, SeekOrigin.Begin)
             stream.Read(arr, 0, count)
             Dim utf As New UnicodeEncoding()
             Return utf.GetString(arr).Trim()

@@ -101,7 +101,7 @@ Public Class ctrlStartSetting
                             s.Refresh()
                             System.Threading.Thread.Sleep(1000)
                             If s.Status = ServiceControllerStatus.Running Then '启动成功
-                                s.[Stop]()
+                                s.Stop()
 
                                 Dim IsStopped As Boolean = False
                                 Dim iStopCount As Integer = 0

@@ -301,7 +301,7 @@ Partial Public Class ProcessPrint
             If part > 0 Then
                 ' A label with no extension, or one other than RPT/MRT, prints nothing yet
                 ' still reaches the confirmation below.
-                Select Case vLABEL.Substring(part + 1).ToString().ToUpper().Trim()
+                Select Case vLABEL.Substring(part + 1).ToUpper().Trim()
                     Case "RPT", "MRT"  '默认
 
                         Dim PrintLabelReportEntity As LabelEntity = GetLabelReportMQ(Printer, vLABEL)
